@@ -78,8 +78,8 @@ namespace Talratra.AutomationServer.Core.Data
         }
 
         /// <summary>
-        /// Allowed moves: NonStarted to Aborted or Running, Running to Finished or Failed, Aborted
-        /// back to NonStarted. Any other move, and any move out of Finished or Failed, returns
+        /// Allowed moves: Created to Edited or Running, Running to Finished or Failed, Edited
+        /// back to Created. Any other move, and any move out of Finished or Failed, returns
         /// false and saves nothing.
         /// </summary>
         public bool ChangeJobState(IJob job, EnumJobState newState, string result)
@@ -88,10 +88,10 @@ namespace Talratra.AutomationServer.Core.Data
             List<EnumJobState> nextStates = new List<EnumJobState>();
             switch (job.State)
             {
-                case EnumJobState.NonStarted:
+                case EnumJobState.Created:
                     nextStates.AddRange(new EnumJobState[] 
                     {
-                        EnumJobState.Aborted,
+                        EnumJobState.Edited,
                         EnumJobState.Running
                     });
                     if (nextStates.Contains(newState))
@@ -130,10 +130,10 @@ namespace Talratra.AutomationServer.Core.Data
                         changeJob = true;
                     }
                     break;
-                case EnumJobState.Aborted:
+                case EnumJobState.Edited:
                     nextStates.AddRange(new EnumJobState[] 
                     {
-                        EnumJobState.NonStarted
+                        EnumJobState.Created
                     });
                     if (nextStates.Contains(newState))
                     {
@@ -425,9 +425,9 @@ namespace Talratra.AutomationServer.Core.Data
         public IJob GetNextJob()
         {
             IJob nextJob = null;
-            // Picks the NonStarted job with the earliest due Execution time; rows with no
+            // Picks the Created job with the earliest due Execution time; rows with no
             // Execution time are never picked.
-            JobQueueDatabase.JobsRow nextJobRow = _database.Jobs.Where(j => j.State == (int)EnumJobState.NonStarted && j.Execution <= DateTime.Now).OrderBy(j => j.Execution).FirstOrDefault();
+            JobQueueDatabase.JobsRow nextJobRow = _database.Jobs.Where(j => j.State == (int)EnumJobState.Created && j.Execution <= DateTime.Now).OrderBy(j => j.Execution).FirstOrDefault();
             if (nextJobRow != null)
             {
                 nextJob = GetJobByRow(nextJobRow);
