@@ -6,4 +6,4 @@ dotnet build Talratra.slnx -nologo -v q
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 export MONO_IOMAP=all
 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
-  tests/*/bin/Debug/net48/*.Tests.dll -parallel none
+  tests/*/bin/Debug/net48/*.Tests.dll -parallel none -noshadow

@@ -101,10 +101,10 @@ Public Class LicenseManager
                 ' never retries.
                 If mSettings.LocalMode Then
                     LMessage = My.Resources.MsgErrorLocalLicenseServer
-                    MessageBox.Show(LMessage, mSettings.MessageBoxErrorTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(LMessage.Replace("{\n}", Chr(13) & Chr(10)), mSettings.MessageBoxErrorTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Else
                     Dim LDialog As New frmConnectionError()
-                    LDialog.Init(mSettings.ApplicationIcon, mSettings.MessageBoxErrorTitle, LMessage, mSettings.ServerName, mSettings.Port, mSettings.RemoteTimeOut)
+                    LDialog.Init(mSettings.ApplicationIcon, mSettings.MessageBoxErrorTitle, LMessage.Replace("{\n}", Chr(13) & Chr(10)), mSettings.ServerName, mSettings.Port, mSettings.RemoteTimeOut)
                     ' Only OK triggers a retry. The new values are written into the shared
                     ' Settings object, so the caller sees them too. The old handler is closed
                     ' before its replacement is built, and WithEvents rewires the log handlers

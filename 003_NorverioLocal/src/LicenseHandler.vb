@@ -98,7 +98,7 @@ Friend Class LicenseHandler
                 Dim LocMachine As String = My.Computer.Name
                 If LocMachine.ToUpperInvariant = ServerName.ToUpperInvariant Then
                     Dim Leaks As List(Of String)
-                    Leaks = GetMAC(LocMachine)
+                    Leaks = Norverio.LicenseService.Interfaces.AddressHelper.GetMAC(LocMachine)
                     ' Falls mehrere Adapter vorhanden sind, reicht eine Übereinstimmung
                     For Each toLeak As String In Leaks
                         If toLeak.ToUpperInvariant = MACAddress.ToUpperInvariant Then

@@ -8,8 +8,16 @@ Class LicenseInfo
     Private mMacAddress As String
     Private mMaintenance As DateTime
     Private mSeats As Integer
-    Private mLicenceIDList As List(Of Guid)
- 
+    Private mLicenceIDList As New List(Of Guid)
+
+    Friend Sub New(ByVal ProductCode As String, ByVal ProductName As String, ByVal ServerName As String, ByVal MACAddress As String, ByVal Maintenance As DateTime)
+        mProductCode = ProductCode
+        mProductName = ProductName
+        mServerName = ServerName
+        mMacAddress = MACAddress
+        mMaintenance = Maintenance
+    End Sub
+
     Public ReadOnly Property ProductCode() As String
         Get
             Return mProductCode
