@@ -30,13 +30,13 @@ namespace Talratra.AutomationServer.GUI
             Properties.Value = property.DefaultValue;
             switch (property.PropertyType)
             {
-                case EnumPropertyType.Boolean:
+                case EnumPropertyType.Bool:
                     Properties.RowEdit = grid.RepositoryItems.Add("CheckEdit");
                     break;
-                case EnumPropertyType.Double:
+                case EnumPropertyType.Numeric:
                     Properties.RowEdit = grid.RepositoryItems.Add("SpinEdit");
                     break;
-                case EnumPropertyType.IPropertyList:
+                case EnumPropertyType.List:
                     RepositoryItemComboBox repositoryItem = grid.RepositoryItems.Add("ComboBoxEdit") as RepositoryItemComboBox;
                     
                     // Set only for list properties; stays null for every other type.

@@ -73,7 +73,7 @@ namespace Talratra.AutomationServer.GUI
 				{
 					switch (row.Property.PropertyType)
 					{
-						case EnumPropertyType.Value:
+						case EnumPropertyType.Text:
 							var prop = row.Property;
 
 							row.Properties.Value = propValue.Value;

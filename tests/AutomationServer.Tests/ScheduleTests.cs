@@ -37,6 +37,19 @@ namespace Talratra.AutomationServer.Tests
         }
 
         [Fact]
+        public void MonthlyDayMinusOneIsTheLastDayOfTheMonth()
+        {
+            var schedule = new ScheduleMonthly { StartTime = new DateTime(2026, 2, 10, 8, 0, 0), UseDays = true };
+            schedule.Months.AddRange(new[] { EnumMonth.February, EnumMonth.April });
+            schedule.Days.AddRange(new[] { -1, 12 });
+            Assert.Equal(new DateTime(2026, 2, 12, 8, 0, 0), schedule.NextStartTime());
+            Assert.Equal(new DateTime(2026, 2, 28, 8, 0, 0), schedule.Clone(new DateTime(2026, 2, 12, 8, 0, 0)).NextStartTime());
+            Assert.Equal(new DateTime(2026, 4, 12, 8, 0, 0), schedule.Clone(new DateTime(2026, 2, 28, 8, 0, 0)).NextStartTime());
+            schedule.Days.Remove(12);
+            Assert.Equal(new DateTime(2026, 4, 30, 8, 0, 0), schedule.Clone(new DateTime(2026, 2, 28, 8, 0, 0)).NextStartTime());
+        }
+
+        [Fact]
         public void MonthlyWeekNumbersTakeTheNextFirstAndLastWeekdayAfterNow()
         {
             var schedule = new ScheduleMonthly { StartTime = DateTime.Today, UseWeekDays = true };

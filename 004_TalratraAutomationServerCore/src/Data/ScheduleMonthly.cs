@@ -34,12 +34,14 @@ namespace Talratra.AutomationServer.Core.Data
             {
                 // Hole das aktuelle Datum...
                 var currentDay = (int)StartTime.Day;
+                // Day -1 stands for the last day of the month.
+                var days = Days.Select(d => d == -1 ? DateTime.DaysInMonth(StartTime.Year, StartTime.Month) : d).ToList();
 
                 // ... und prüfe, ob noch ein Tag übrig für den gleichen Monat ist
-                if (Days.Count(d => d > currentDay & d <= DateTime.DaysInMonth(StartTime.Year, StartTime.Month)) > 0)
+                if (days.Count(d => d > currentDay & d <= DateTime.DaysInMonth(StartTime.Year, StartTime.Month)) > 0)
                 {
                     // ... und holen den ersten Tag
-                    var day = Days.Where(d => d > currentDay).OrderBy(d => d).FirstOrDefault();
+                    var day = days.Where(d => d > currentDay).OrderBy(d => d).FirstOrDefault();
 
                     // Days is filtered by month length in the check above but not here, so this
                     // picks the smallest day above the current one even if it is out of range for
@@ -55,7 +57,7 @@ namespace Talratra.AutomationServer.Core.Data
                     var month = (int)Months.OrderBy(m => (int)m).FirstOrDefault();
 
                     // Holen den ersten Tag aus der Liste
-                    var day = Days.OrderBy(d => d).FirstOrDefault();
+                    var day = Days.OrderBy(d => d == -1 ? 32 : d).FirstOrDefault();
 
                     // Prüfe, ob noch ein nächsten Monat gibt
                     if (Months.Count(m => (int)m > StartTime.Month) > 0)
@@ -70,7 +72,7 @@ namespace Talratra.AutomationServer.Core.Data
                     // With no later month the first selected month of next year is used. Example:
                     // start in November with Months March and May gives March of the next year. An
                     // empty Months or Days gives 0 here and the constructor throws.
-                    result = new DateTime(year, month, day, StartTime.Hour, StartTime.Minute, StartTime.Second);
+                    result = new DateTime(year, month, day == -1 ? DateTime.DaysInMonth(year, month) : day, StartTime.Hour, StartTime.Minute, StartTime.Second);
                 }
             }
 

@@ -23,7 +23,7 @@ namespace Talratra.AutomationServer.GUI.Scheduler
                     _intervalList.Add(new ScheduleInfo("Daily", EnumScheduleType.Daily));
                     _intervalList.Add(new ScheduleInfo("Weekly", EnumScheduleType.Weekly));
                     _intervalList.Add(new ScheduleInfo("Monthly", EnumScheduleType.Monthly));
-                    _intervalList.Add(new ScheduleInfo("Once", EnumScheduleType.OneTime));
+                    _intervalList.Add(new ScheduleInfo("Once", EnumScheduleType.Once));
                 }
 
                 return _intervalList; 
