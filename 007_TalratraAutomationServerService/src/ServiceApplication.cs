@@ -44,7 +44,7 @@ namespace Talratra.AutomationServer.Service {
 
             // init the automation server
             var serverSettings = new ServerSettings {
-                DatabaseMode = EnumDatabaseMode.XMLDatabase,
+                DatabaseMode = EnumDatabaseMode.XML,
                 XMLDatabaseFileName = Path.Combine(_commonApplicationDataPath, "jobqueue.database")
             };
             // Plugins must be loaded before this call because their job definition list is handed

@@ -14,7 +14,7 @@ namespace Talratra.AutomationServer.Service
     public partial class frmInfo : Form
     {
         #region Attributes
-        private Settings _licenseSettings;
+        private Norverio.Common.Settings _licenseSettings;
         private LicenseData _licenseData;
         private ServiceApplication _application;
         #endregion
@@ -35,7 +35,7 @@ namespace Talratra.AutomationServer.Service
         /// Must be called before the form is shown; the event handlers read the three fields set
         /// here.
         /// </summary>
-        public void Init( Settings licenseSettings, LicenseData licenseData, ServiceApplication application )
+        public void Init( Norverio.Common.Settings licenseSettings, LicenseData licenseData, ServiceApplication application )
         {
             this._licenseSettings = licenseSettings;
             this._licenseData = licenseData;
@@ -48,11 +48,11 @@ namespace Talratra.AutomationServer.Service
             this.txtMAC.Text = _licenseData.MACAddress;
             switch ( this._licenseData.State )
             {
-                case EnumLicenseState.VALID:
+                case EnumLicenseState.ValidLicense:
                     this.txtLicenseState.Text = Resources.LicenseState_Valid;
                 break;
 
-                case EnumLicenseState.TRIAL:
+                case EnumLicenseState.TrialLicense:
                     this.txtLicenseState.Text = Resources.LicenseState_Trial;
                 break;
 

@@ -73,8 +73,8 @@ namespace Talratra.AutomationServer.Service
 
         private void UpdateButtonState()
         {
-            tsbJobDelete.Enabled = _selectedJob != null && _selectedJob.State == EnumJobState.Scheduled;
-            tsbJobEdit.Enabled = _selectedJob != null && _selectedJob.State == EnumJobState.Scheduled;
+            tsbJobDelete.Enabled = _selectedJob != null && _selectedJob.State == EnumJobState.Created;
+            tsbJobEdit.Enabled = _selectedJob != null && _selectedJob.State == EnumJobState.Created;
             // Restart is offered for Failed jobs. It is also offered for jobs still marked
             // Running, but only while the processor is fully Stopped, not Stopping.
             tsbRestart.Enabled = _selectedJob != null &&
@@ -181,9 +181,9 @@ namespace Talratra.AutomationServer.Service
                 return;
             }
 
-            // The job is set to Locked before the dialog opens. If that state change fails,
+            // The job is set to Edited before the dialog opens. If that state change fails,
             // nothing is edited.
-            if (_application.AutomationServer.Datahandler.ChangeJobState(_selectedJob, EnumJobState.Locked))
+            if (_application.AutomationServer.Datahandler.ChangeJobState(_selectedJob, EnumJobState.Edited))
             {
                 var frmJob = new frmJob();
                 frmJob.Init(_application.PluginHandler.JobDefinitionList);
@@ -193,16 +193,16 @@ namespace Talratra.AutomationServer.Service
                 {
                     frmJob.Save(_selectedJob);
                     ((Job)_selectedJob).InitExecutionTime();
-                    // The job is still Locked at this point, so it is put back to Scheduled before
+                    // The job is still Edited at this point, so it is put back to Created before
                     // being submitted.
-                    _selectedJob.State = EnumJobState.Scheduled;
+                    _selectedJob.State = EnumJobState.Created;
                     _application.AutomationServer.Datahandler.SubmitJob(_selectedJob);
                 }
                 else
                 {
-                    // On cancel the job goes back from Locked to Scheduled; without this it would
-                    // stay Locked.
-                    _application.AutomationServer.Datahandler.ChangeJobState(_selectedJob, EnumJobState.Scheduled);
+                    // On cancel the job goes back from Edited to Created; without this it would
+                    // stay Edited.
+                    _application.AutomationServer.Datahandler.ChangeJobState(_selectedJob, EnumJobState.Created);
                 }
             }
         }
