@@ -1,4 +1,5 @@
 Imports System.Net
+Imports System.Windows.Forms
 Imports System.Net.Sockets
 Imports Norverio.Common
 Imports Res = Norverio.Common.My.Resources.Resources
@@ -25,12 +26,16 @@ Public Class LicenseManagerTests
         manager.Close()
     End Function
 
+    Private Shared Function StartServer(ByVal Port As Integer) As Process
+        StartServer = Process.Start(New ProcessStartInfo("mono", "NorverioLicenseServer.exe " & Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Assert.StartsWith("Licence server stand-in listening", StartServer.StandardOutput.ReadLine())
+    End Function
+
     <Fact>
     Public Sub NetworkModeWithTheStandInRunningIsConnectedAndRefused()
         Dim port = FreePort()
-        Dim server = Process.Start(New ProcessStartInfo("mono", "NorverioLicenseServer.exe " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim server = StartServer(port)
         Try
-            Assert.StartsWith("Licence server stand-in listening", server.StandardOutput.ReadLine())
             Dim result = Check(NewSettings(port))
             Assert.True(result.Error)
             Assert.Equal(EnumLicenseState.NotLicensed, result.LicenseState)
@@ -47,6 +52,45 @@ Public Class LicenseManagerTests
         Dim result = Check(NewSettings(port))
         Assert.True(result.Error)
         Assert.Equal(Res.MsgErrorLicenseServer.Replace("{SERVERANDPORTNAME}", "localhost:" & port), result.ErrorMessage)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionErrorRetryReconnectsWithTheNewValues()
+        Dim port = FreePort()
+        Dim server = StartServer(port)
+        Dim settings = NewSettings(FreePort())
+        Dim oldPort = settings.Port
+        Dim shown As New List(Of String)
+        ' Answers the windows CheckLicense shows: the connection error gets the stand-in's port and Retry,
+        ' the refusal's message box OK.
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each window In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
+                                       Dim dialog = TryCast(window, frmConnectionError)
+                                       If dialog IsNot Nothing Then
+                                           shown.Add(dialog.lblErrorMessage.Text)
+                                           dialog.numPort.Value = port
+                                           dialog.btnRetry.PerformClick()
+                                       ElseIf window.GetType().Name = "MessageBoxForm" Then
+                                           shown.Add(window.Text)
+                                           window.DialogResult = DialogResult.OK
+                                       End If
+                                   Next
+                               End Sub
+        Try
+            Dim manager As New LicenseManager(settings)
+            manager.Init()
+            timer.Start()
+            Assert.False(manager.CheckLicense())
+            Assert.Equal(port, settings.Port)
+            Assert.Equal(2, shown.Count)
+            Assert.StartsWith("The license server's localhost:" & oldPort, shown(0))
+            Assert.DoesNotContain("{\n}", shown(0))
+            manager.Close()
+        Finally
+            timer.Dispose()
+            server.Kill()
+        End Try
     End Sub
 
     <Fact>
