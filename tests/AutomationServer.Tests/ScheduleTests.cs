@@ -50,6 +50,19 @@ namespace Talratra.AutomationServer.Tests
         }
 
         [Fact]
+        public void MonthlyDaysRunOnlyInSelectedMonthsThatHoldTheDay()
+        {
+            var schedule = new ScheduleMonthly { StartTime = new DateTime(2026, 1, 31, 8, 0, 0), UseDays = true };
+            schedule.Months.AddRange(new[] { EnumMonth.January, EnumMonth.February, EnumMonth.March });
+            schedule.Days.Add(31);
+            Assert.Equal(new DateTime(2026, 3, 31, 8, 0, 0), schedule.NextStartTime());
+            schedule.Months.Remove(EnumMonth.January);
+            Assert.Equal(new DateTime(2027, 3, 31, 8, 0, 0), schedule.Clone(new DateTime(2026, 3, 31, 8, 0, 0)).NextStartTime());
+            schedule.Days.Add(20);
+            Assert.Equal(new DateTime(2026, 2, 20, 8, 0, 0), schedule.Clone(new DateTime(2026, 1, 10, 8, 0, 0)).NextStartTime());
+        }
+
+        [Fact]
         public void MonthlyWeekNumbersTakeTheNextFirstAndLastWeekdayAfterNow()
         {
             var schedule = new ScheduleMonthly { StartTime = DateTime.Today, UseWeekDays = true };

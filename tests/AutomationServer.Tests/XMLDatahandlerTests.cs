@@ -129,10 +129,13 @@ namespace Talratra.AutomationServer.Tests
                 handler.SubmitJob(job);
             }
             handler.ChangeJobState(handler.GetNextJob(), EnumJobState.Failed, "no");
+            handler = Open();
             handler.DeleteJob(deleted);
+            Assert.Equal(2, handler.GetJobList(10).Count);
             Assert.Equal(2, Open().GetJobList(10).Count);
 
             handler.PurgeJobList();
+            Assert.Equal(kept.Id, handler.GetJobList(10).Single().Id);
             Assert.Equal(kept.Id, Open().GetJobList(10).Single().Id);
         }
     }

@@ -36,16 +36,18 @@ namespace Talratra.AutomationServer.Core.Data
                 var currentDay = (int)StartTime.Day;
                 // Day -1 stands for the last day of the month.
                 var days = Days.Select(d => d == -1 ? DateTime.DaysInMonth(StartTime.Year, StartTime.Month) : d).ToList();
+                // The smallest selected day that the month holds, or 0 when it holds none. Only
+                // selected months that hold one of the days are taken below.
+                int FirstDay(int y, int m) => Days.Select(d => d == -1 ? DateTime.DaysInMonth(y, m) : d).Where(d => d <= DateTime.DaysInMonth(y, m)).OrderBy(d => d).FirstOrDefault();
 
                 // ... und prüfe, ob noch ein Tag übrig für den gleichen Monat ist
-                if (days.Count(d => d > currentDay & d <= DateTime.DaysInMonth(StartTime.Year, StartTime.Month)) > 0)
+                if (Months.Contains((EnumMonth)StartTime.Month) & days.Count(d => d > currentDay & d <= DateTime.DaysInMonth(StartTime.Year, StartTime.Month)) > 0)
                 {
                     // ... und holen den ersten Tag
                     var day = days.Where(d => d > currentDay).OrderBy(d => d).FirstOrDefault();
 
-                    // Days is filtered by month length in the check above but not here, so this
-                    // picks the smallest day above the current one even if it is out of range for
-                    // the month.
+                    // The check above found a day in range, so the smallest day above the current
+                    // one is in range too.
                     result = new DateTime(StartTime.Year, StartTime.Month, day, StartTime.Hour, StartTime.Minute, StartTime.Second);
                 }
                 else
@@ -54,25 +56,23 @@ namespace Talratra.AutomationServer.Core.Data
                     var year = StartTime.Year + 1;
 
                     // Hole den ersten Wert aus der sortierte Liste der Monate
-                    var month = (int)Months.OrderBy(m => (int)m).FirstOrDefault();
-
-                    // Holen den ersten Tag aus der Liste
-                    var day = Days.OrderBy(d => d == -1 ? 32 : d).FirstOrDefault();
+                    var month = (int)Months.Where(m => FirstDay(year, (int)m) > 0).OrderBy(m => (int)m).FirstOrDefault();
 
                     // Prüfe, ob noch ein nächsten Monat gibt
-                    if (Months.Count(m => (int)m > StartTime.Month) > 0)
+                    if (Months.Count(m => (int)m > StartTime.Month && FirstDay(StartTime.Year, (int)m) > 0) > 0)
                     {
                         // ... wenn er vorhanden ist, dann wird dieser genommen...
-                        month = (int)Months.Where(m => (int)m > StartTime.Month).OrderBy(m => (int)m).FirstOrDefault();
+                        month = (int)Months.Where(m => (int)m > StartTime.Month && FirstDay(StartTime.Year, (int)m) > 0).OrderBy(m => (int)m).FirstOrDefault();
 
                         // ... unter Beachtung, dass er im selben Jahr liegt
                         year = StartTime.Year;
                     }
 
                     // With no later month the first selected month of next year is used. Example:
-                    // start in November with Months March and May gives March of the next year. An
-                    // empty Months or Days gives 0 here and the constructor throws.
-                    result = new DateTime(year, month, day == -1 ? DateTime.DaysInMonth(year, month) : day, StartTime.Hour, StartTime.Minute, StartTime.Second);
+                    // start in November with Months March and May gives March of the next year. A
+                    // month that holds none of the days is passed over. An empty Months or Days, or
+                    // days that no selected month of that year holds, give 0 here and this throws.
+                    result = new DateTime(year, month, FirstDay(year, month), StartTime.Hour, StartTime.Minute, StartTime.Second);
                 }
             }
 

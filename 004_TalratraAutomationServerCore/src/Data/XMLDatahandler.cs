@@ -458,6 +458,9 @@ namespace Talratra.AutomationServer.Core.Data
                     value.Delete();
                 }
                 jobRow.Delete();
+                // Accepting the deletion takes the rows out of the tables; a row read from the file
+                // would otherwise stay behind as a deleted row that later queries cannot read.
+                _database.AcceptChanges();
                 // Each deleted job rewrites the file once, so purging many jobs writes the file
                 // many times.
                 SaveDatabase();
