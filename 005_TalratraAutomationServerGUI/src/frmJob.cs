@@ -93,7 +93,8 @@ namespace Talratra.AutomationServer.GUI
 
 		public void Save(IJob job)
 		{
-			job.JobDefinitionId = _currentJobDefinition.JobDefinitionId;
+			// A job whose type is not offered keeps its type until another one is chosen.
+			job.JobDefinitionId = _currentJobDefinition?.JobDefinitionId ?? job.JobDefinitionId;
 
 			// Values are rebuilt from the current rows, so values for properties the chosen type
 			// lacks are not kept.

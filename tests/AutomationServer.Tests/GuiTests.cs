@@ -44,6 +44,10 @@ namespace Talratra.AutomationServer.Tests
                 form.Save(copy);
                 Assert.Equal(12d, copy.PropertyValues.Single().Value);
                 Assert.Equal(3, Assert.IsType<ScheduleDaily>(copy.Schedule).Repeat);
+                job.JobDefinitionId = "GONE";
+                form.LoadData(job);
+                form.Save(job);
+                Assert.Equal("GONE", job.JobDefinitionId);
             }
         }
 
