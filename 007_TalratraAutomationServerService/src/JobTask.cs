@@ -55,12 +55,14 @@ namespace Talratra.AutomationServer.Service
             try
             {
                 string result;
-                if (_jobHandler.Execute(_job, cancellationToken, out result))
+                // The result is set before the final state, which the processor polls for.
+                bool finished = _jobHandler.Execute(_job, cancellationToken, out result);
+                Result = result;
+
+                if (finished)
                     _state = EnumJobTaskState.Finished;
                 else
                     _state = EnumJobTaskState.Failed;
-                
-                Result = result;
             }
             catch (Exception ex)
             {

@@ -104,6 +104,8 @@ namespace Talratra.AutomationServer.Service
                     lblStatus.Text = "Status: Stopped";
                     break;
             }
+            // Restart of a Running job depends on the processor's state.
+            UpdateButtonState();
         }
 
 		private bool CheckLicense()
@@ -155,7 +157,7 @@ namespace Talratra.AutomationServer.Service
 
         private void tsbJobNew_Click(object sender, EventArgs e)
         {
-            var frmJob = new frmJob();
+            using var frmJob = new frmJob();
             frmJob.Init(_application.PluginHandler.JobDefinitionList);
 
             if (frmJob.ShowDialog() == DialogResult.OK)
@@ -185,7 +187,7 @@ namespace Talratra.AutomationServer.Service
             // nothing is edited.
             if (_application.AutomationServer.Datahandler.ChangeJobState(_selectedJob, EnumJobState.Edited))
             {
-                var frmJob = new frmJob();
+                using var frmJob = new frmJob();
                 frmJob.Init(_application.PluginHandler.JobDefinitionList);
                 frmJob.LoadData(_selectedJob);
 
@@ -267,7 +269,7 @@ namespace Talratra.AutomationServer.Service
 
 		private void tsbAbout_Click(object sender, EventArgs e)
 		{
-		    var frm = new frmInfo();
+		    using var frm = new frmInfo();
             frm.Init(_application.SettingsHandler.LicenseSettings, _application.LicenseManager.LicenseData, _application);
 		    frm.ShowDialog();
 		}
