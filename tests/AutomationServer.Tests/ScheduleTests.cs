@@ -60,6 +60,9 @@ namespace Talratra.AutomationServer.Tests
             Assert.Equal(new DateTime(2027, 3, 31, 8, 0, 0), schedule.Clone(new DateTime(2026, 3, 31, 8, 0, 0)).NextStartTime());
             schedule.Days.Add(20);
             Assert.Equal(new DateTime(2026, 2, 20, 8, 0, 0), schedule.Clone(new DateTime(2026, 1, 10, 8, 0, 0)).NextStartTime());
+            schedule.Days.Remove(20);
+            schedule.Months.Remove(EnumMonth.March);
+            Assert.Null(schedule.Clone(new DateTime(2026, 2, 10, 8, 0, 0)).NextStartTime());
         }
 
         [Fact]

@@ -71,8 +71,8 @@ namespace Talratra.AutomationServer.Core.Data
                     // With no later month the first selected month of next year is used. Example:
                     // start in November with Months March and May gives March of the next year. A
                     // month that holds none of the days is passed over. An empty Months or Days, or
-                    // days that no selected month of that year holds, give 0 here and this throws.
-                    result = new DateTime(year, month, FirstDay(year, month), StartTime.Hour, StartTime.Minute, StartTime.Second);
+                    // days that no selected month of that year holds, give 0 here and no next start.
+                    result = month == 0 ? (DateTime?)null : new DateTime(year, month, FirstDay(year, month), StartTime.Hour, StartTime.Minute, StartTime.Second);
                 }
             }
 
