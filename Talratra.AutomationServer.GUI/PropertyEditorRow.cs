@@ -49,7 +49,7 @@ namespace Talratra.AutomationServer.GUI
                     // The items are IListValue objects, so both the closed editor text and each
                     // drop-down entry are mapped to DisplayName.
                     repositoryItem.CustomDisplayText += ComboItem_CustomDisplayText;
-                    repositoryItem.CustomItemDisplayText += ComboItem__CustomItemDisplayText;
+                    repositoryItem.CustomItemDisplayText += ComboItem_CustomItemDisplayText;
                     // Overrides the default set above with the list's own DefaultValue.
                     Properties.Value = _listProperty.DefaultValue;
                     Properties.RowEdit = repositoryItem;
@@ -62,21 +62,21 @@ namespace Talratra.AutomationServer.GUI
           
         }
 
-        void ComboItem__CustomItemDisplayText(object sender, CustomItemDisplayTextEventArgs e)
+        void ComboItem_CustomItemDisplayText(object sender, CustomItemDisplayTextEventArgs e)
         {
-            e.DisplayText = SetDisplayText(e.Value as IListValue);
+            e.DisplayText = GetDisplayText(e.Value as IListValue);
 
         }
 
         void ComboItem_CustomDisplayText(object sender, CustomDisplayTextEventArgs e)
         {
-            e.DisplayText = SetDisplayText(e.Value as IListValue);
+            e.DisplayText = GetDisplayText(e.Value as IListValue);
         }
      
         /// <summary>
         /// Returns an empty string when the value is null or not an IListValue.
         /// </summary>
-        string SetDisplayText(IListValue listValue)
+        string GetDisplayText(IListValue listValue)
         {
             if (null != listValue )
             {

@@ -9,7 +9,7 @@ namespace Talratra.AutomationServer.GUI
 {
 	public class frmJob : Form
 	{
-		private List<IJobDefinition> _jobHandlerList;
+		private List<IJobDefinition> _jobDefinitionList;
 		private IJobDefinition _currentJobDefinition;
 		private uctJobScheduler _schedulerControl;
 		private DevExpress.XtraVerticalGrid.Rows.EditorRow _rowDefinition;
@@ -40,12 +40,12 @@ namespace Talratra.AutomationServer.GUI
 
 
 		/// <summary>
-		/// init job job types for current job server
+		/// init job types for current job server
 		/// </summary>
-		/// <param name="jobHandlerList"></param>
-		public void Init(List<IJobDefinition> jobHandlerList)
+		/// <param name="jobDefinitionList"></param>
+		public void Init(List<IJobDefinition> jobDefinitionList)
 		{
-			_jobHandlerList = jobHandlerList;
+			_jobDefinitionList = jobDefinitionList;
 			InitCommonGrid();
 		}
 
@@ -54,7 +54,7 @@ namespace Talratra.AutomationServer.GUI
 		{
 			// If no offered type has the job's definition id, this is null, the options grid stays
 			// empty and none of the stored values are shown.
-			_currentJobDefinition = _jobHandlerList.Where(d => d.JobDefinitionId == job.JobDefinitionId).FirstOrDefault();
+			_currentJobDefinition = _jobDefinitionList.Where(d => d.JobDefinitionId == job.JobDefinitionId).FirstOrDefault();
 			_rowDefinition.Properties.Value = _currentJobDefinition;
 
 			// The option rows are rebuilt from the definition's properties, so this must run
@@ -74,8 +74,6 @@ namespace Talratra.AutomationServer.GUI
 					switch (row.Property.PropertyType)
 					{
 						case EnumPropertyType.Text:
-							var prop = row.Property;
-
 							row.Properties.Value = propValue.Value;
 							break;
 
@@ -98,7 +96,7 @@ namespace Talratra.AutomationServer.GUI
 
 			// Values are rebuilt from the current rows, so values for properties the chosen type
 			// lacks are not kept.
-			job.PropertyValues.Clear(); ;
+			job.PropertyValues.Clear();
 
 			PropertyValue pv;
 
@@ -127,7 +125,7 @@ namespace Talratra.AutomationServer.GUI
 			var jobTypeEditor = gridCommon.RepositoryItems.Add("ComboBoxEdit") as DevExpress.XtraEditors.Repository.RepositoryItemComboBox;
 			// Text entry is blocked, so only an offered type can be picked.
 			jobTypeEditor.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor;
-			jobTypeEditor.Items.AddRange(_jobHandlerList.ToArray());
+			jobTypeEditor.Items.AddRange(_jobDefinitionList.ToArray());
 			jobTypeEditor.CustomDisplayText += JobTypeEditor_CustomDisplayText;
 			jobTypeEditor.CustomItemDisplayText += JobTypeEditor_CustomItemDisplayText;
 			jobTypeEditor.SelectedIndexChanged += JobTypeEditor_SelectedIndexChanged;
@@ -135,7 +133,7 @@ namespace Talratra.AutomationServer.GUI
 
 			// The list must hold at least one type, and the first one is the default for a new
 			// job.
-			_currentJobDefinition = _jobHandlerList[0];
+			_currentJobDefinition = _jobDefinitionList[0];
 			_rowDefinition.Properties.Value = _currentJobDefinition;
 
 			gridCommon.Rows.Add(_rowDefinition);
@@ -199,7 +197,7 @@ namespace Talratra.AutomationServer.GUI
 
 		}
 
-		private void accordionControlElement2_Click(object sender, EventArgs e)
+		private void elementOptions_Click(object sender, EventArgs e)
 		{
 
 		}
@@ -306,7 +304,7 @@ namespace Talratra.AutomationServer.GUI
 			this.elementOptions.Name = "elementOptions";
 			this.elementOptions.Style = DevExpress.XtraBars.Navigation.ElementStyle.Item;
 			this.elementOptions.Text = "Options";
-			this.elementOptions.Click += new EventHandler(this.accordionControlElement2_Click);
+			this.elementOptions.Click += new EventHandler(this.elementOptions_Click);
 			// 
 			// containerOptions
 			// 
