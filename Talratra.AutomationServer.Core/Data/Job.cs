@@ -64,7 +64,7 @@ namespace Talratra.AutomationServer.Core.Data
                 // unchanged; the cast throws if an item is not a PropertyValue.
                 foreach (PropertyValue item in PropertyValues)
                 {
-                    newJob.PropertyValues.Add((IPropertyValue)item.Clone());
+                    newJob.PropertyValues.Add(item.Clone());
                 }
                 // Must follow the schedule clone, since the execution time is read from the new
                 // schedule.

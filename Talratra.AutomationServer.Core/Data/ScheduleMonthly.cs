@@ -33,7 +33,7 @@ namespace Talratra.AutomationServer.Core.Data
             if (UseDays == true)
             {
                 // Hole das aktuelle Datum...
-                var currentDay = (int)StartTime.Day;
+                var currentDay = StartTime.Day;
                 // Day -1 stands for the last day of the month.
                 var days = Days.Select(d => d == -1 ? DateTime.DaysInMonth(StartTime.Year, StartTime.Month) : d).ToList();
                 // The smallest selected day that the month holds, or 0 when it holds none. Only
@@ -118,10 +118,10 @@ namespace Talratra.AutomationServer.Core.Data
                     foreach (int month in Months)
                     {
                         // Prüfe anhand der im Monat vorhandenen Tage, welcher Tag welchem Wochentag entspricht
-                        for (var day = 1; day <= DateTime.DaysInMonth(year, (int)month); day++)
+                        for (var day = 1; day <= DateTime.DaysInMonth(year, month); day++)
                         {
                             // Prüfe, anhand eines aktuellen Datums...
-                            var d = new DateTime(year, (int)month, day, StartTime.Hour, StartTime.Minute, StartTime.Second);
+                            var d = new DateTime(year, month, day, StartTime.Hour, StartTime.Minute, StartTime.Second);
 
 
                             // ... von welchem Typ es ist...
@@ -162,44 +162,44 @@ namespace Talratra.AutomationServer.Core.Data
                                 // muss hier die gefundene Daten abgeprüft werden
 
                                 // Dummy für die entsprechende Liste
-                                List<DateTime> dumpWeek = null;
+                                List<DateTime> weekdayDates = null;
 
                                 // Setze anhand des Wochentages die ensprechende...
                                 switch (weekday)
                                 {
                                     // ... Liste der gefunden Wochentage.
                                     case EnumWeekday.Sunday:
-                                        dumpWeek = daysSun;
+                                        weekdayDates = daysSun;
                                         break;
 
                                     case EnumWeekday.Monday:
-                                        dumpWeek = daysMon;
+                                        weekdayDates = daysMon;
                                         break;
 
                                     case EnumWeekday.Tuesday:
-                                        dumpWeek = daysTue;
+                                        weekdayDates = daysTue;
                                         break;
 
                                     case EnumWeekday.Wednesday:
-                                        dumpWeek = daysWed;
+                                        weekdayDates = daysWed;
                                         break;
 
                                     case EnumWeekday.Thursday:
-                                        dumpWeek = daysThu;
+                                        weekdayDates = daysThu;
                                         break;
 
                                     case EnumWeekday.Friday:
-                                        dumpWeek = daysFri;
+                                        weekdayDates = daysFri;
                                         break;
 
                                     case EnumWeekday.Saturday:
-                                        dumpWeek = daysSat;
+                                        weekdayDates = daysSat;
                                         break;
                                 }
 
                                 // Bilde die Liste, so das nur die Werte innerhalb des entsprechenden
                                 // Jahres uns Monats enthalten sind. Betrachte nur diese Werte
-                                dumpWeek = dumpWeek.Where(d => d.Year == year & d.Month == month).ToList();
+                                weekdayDates = weekdayDates.Where(d => d.Year == year & d.Month == month).ToList();
 
                                 // Setze Anhand der Nummer der Woche...
                                 switch (weekNumber)
@@ -209,12 +209,12 @@ namespace Talratra.AutomationServer.Core.Data
                                         // An empty list makes LastOrDefault and FirstOrDefault add
                                         // DateTime.MinValue, which the later filter on now
                                         // removes.
-                                        startTimes.Add(dumpWeek.LastOrDefault());
+                                        startTimes.Add(weekdayDates.LastOrDefault());
                                         break;
 
                                     // ... den ersten der gefundene Wochentage...
                                     case EnumWeekNumber.First:
-                                        startTimes.Add(dumpWeek.FirstOrDefault());
+                                        startTimes.Add(weekdayDates.FirstOrDefault());
                                         break;
 
                                     // ... den zweiten der gefundene Wochentage...
@@ -222,21 +222,21 @@ namespace Talratra.AutomationServer.Core.Data
                                         // This index assumes at least two matches in the month.
                                         // Every weekday occurs at least four times a month, so
                                         // this holds for the second and third.
-                                        startTimes.Add(dumpWeek[1]);
+                                        startTimes.Add(weekdayDates[1]);
                                         break;
 
                                     // ... den dritten der gefundene Wochentage...
                                     case EnumWeekNumber.Third:
-                                        startTimes.Add(dumpWeek[2]);
+                                        startTimes.Add(weekdayDates[2]);
                                         break;
 
                                     // ...den vierten oder letzten der gefundene Wochentage
                                     case EnumWeekNumber.Fourth:
                                         // A month holds four or five of each weekday, so the
                                         // fourth normally exists; the check only guards the index.
-                                        if ((3) <= dumpWeek.Count - 1)
+                                        if (3 <= weekdayDates.Count - 1)
                                         {
-                                            startTimes.Add(dumpWeek[3]);
+                                            startTimes.Add(weekdayDates[3]);
                                         }
                                         break;
                                 }
