@@ -101,7 +101,7 @@ namespace Talratra.AutomationServer.Service
             this.tsbStop.Size = new System.Drawing.Size(70, 51);
             this.tsbStop.Text = "Stop Server";
             this.tsbStop.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText;
-            this.tsbStop.Click += new System.EventHandler(this.tsbPause_Click);
+            this.tsbStop.Click += new System.EventHandler(this.tsbStop_Click);
             // 
             // tsbStart
             // 
@@ -111,7 +111,7 @@ namespace Talratra.AutomationServer.Service
             this.tsbStart.Size = new System.Drawing.Size(70, 51);
             this.tsbStart.Text = "Start Server";
             this.tsbStart.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText;
-            this.tsbStart.Click += new System.EventHandler(this.tsbResume_Click);
+            this.tsbStart.Click += new System.EventHandler(this.tsbStart_Click);
             // 
             // toolStripSeparator2
             // 

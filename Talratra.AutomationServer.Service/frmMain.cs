@@ -214,12 +214,12 @@ namespace Talratra.AutomationServer.Service
             Close();
         }
 
-        private void tsbPause_Click(object sender, EventArgs e)
+        private void tsbStop_Click(object sender, EventArgs e)
         {
             _application.JobProcessor.Stop();
         }
 
-        private void tsbResume_Click(object sender, EventArgs e)
+        private void tsbStart_Click(object sender, EventArgs e)
         {
             _application.JobProcessor.Start();
         }

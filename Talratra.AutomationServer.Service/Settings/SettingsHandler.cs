@@ -23,7 +23,7 @@ namespace Talratra.AutomationServer.Service.Settings {
         private readonly string _applicationDataPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), @"Talratra\Talratra.Testplan.Author");
 
         // this folder contains Talratra.AutomationServer.Service.exe.config
-        // this file is often edited by the user (ourside .NET)
+        // this file is often edited by the user (outside .NET)
         private readonly string _installationPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
 
 
