@@ -34,11 +34,12 @@ namespace Talratra.AutomationServer.Core.Data
             {
                 // Hole das aktuelle Datum...
                 var currentDay = StartTime.Day;
-                // Day -1 stands for the last day of the month.
-                var days = Days.Select(d => d == -1 ? DateTime.DaysInMonth(StartTime.Year, StartTime.Month) : d).ToList();
+                // The selected days of a month; day -1 stands for its last day.
+                IEnumerable<int> DaysOf(int y, int m) => Days.Select(d => d == -1 ? DateTime.DaysInMonth(y, m) : d);
+                var days = DaysOf(StartTime.Year, StartTime.Month).ToList();
                 // The smallest selected day that the month holds, or 0 when it holds none. Only
                 // selected months that hold one of the days are taken below.
-                int FirstDay(int y, int m) => Days.Select(d => d == -1 ? DateTime.DaysInMonth(y, m) : d).Where(d => d <= DateTime.DaysInMonth(y, m)).OrderBy(d => d).FirstOrDefault();
+                int FirstDay(int y, int m) => DaysOf(y, m).Where(d => d <= DateTime.DaysInMonth(y, m)).OrderBy(d => d).FirstOrDefault();
 
                 // ... und prüfe, ob noch ein Tag übrig für den gleichen Monat ist
                 if (Months.Contains((EnumMonth)StartTime.Month) & days.Count(d => d > currentDay & d <= DateTime.DaysInMonth(StartTime.Year, StartTime.Month)) > 0)
